@@ -1,0 +1,48 @@
+Public Class SpLigItemViewModel
+    Inherits BaseItemViewModel
+
+    Public Sub New()
+
+    End Sub
+
+    Public Sub New(rowView As DataRowView)
+        MyBase.New(rowView)
+    End Sub
+
+    Protected Overrides Sub OnOpenItem(param As Object)
+        If Me.Data IsNot Nothing Then
+            Try
+                TORTERIO.SessionService.Set("RKVView_Plugin_Foreground", "Immobilienberichte")
+                ' The target record is passed as three semicolon-separated parts:
+                ' "LIEGID;JAHR;QUARTAL".
+                TORTERIO.SessionService.Set("LIGInv_ShowQuartal", Me.Data.Item("LIEGID").ToString & ";" & Me.Data.Item("JAHR").ToString & ";" & Me.Data.Item("QUARTAL").ToString)
+            Catch ex As Exception
+                MsgBox("Fehler beim Anzeigen des LIG Inventarisierung!" & vbCrLf & ex.ToString, MsgBoxStyle.Exclamation, "LIG Inventarisierung anzeigen...")
+            End Try
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' There is no Try here. A DBNull or missing ABSCHLUSS value throws out of the Data setter and
+    ''' out of the constructor. Status is never set.
+    ''' </summary>
+    Public Overrides Sub SetStatus()
+        If Me.Data IsNot Nothing Then
+            'Umsetzung: benötigte Rückgabewerte
+            '1. Status, 2. Status-Text 3. Statusfarbe als Hexwert "#XXXXXXXX"
+            'Alles drei als Objekt-Eigenschaften setzen!
+            '-----------------------------------------------------------------
+            If Me.Data.Item("ABSCHLUSS") = True Then
+                Me.StatusText = "Abgeschlossen"
+                Me.StatusColor = "#008000"
+            Else
+                Me.StatusText = "Offen"
+                Me.StatusColor = "#FF0000"
+            End If
+        End If
+    End Sub
+
+    Protected Overrides Function OnCanOpenItem(param As Object) As Boolean
+        Return True
+    End Function
+End Class
