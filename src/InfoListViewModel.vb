@@ -19,6 +19,8 @@ Imports System.Windows
 Imports System.Windows.Media
 Imports System.Windows.Media.Imaging
 Imports DOX.Framework.Core
+Imports TORTERIO.Wpf.Controls
+Imports Threading = System.Threading
 
 Public Class InfoListViewModel
     Implements INotifyPropertyChanged
@@ -137,7 +139,7 @@ Public Class InfoListViewModel
                 End If
 
                 For Each tFilter As spFilter In value
-                    tFilter.ShowInCalender = False
+                    tFilter.ShowInCalender = True
                 Next
             Else
                 Me.FilterAll.ShowInCalender = False
@@ -897,7 +899,7 @@ Public Class InfoListViewModel
         m_DataTable.Columns.Add("ModulInfo", GetType([String]))
         m_DataTable.Columns.Add("Data", GetType([DataRowView]))
         m_DataTable.Columns.Add("Filter", GetType([String]))
-        m_DataTable.Columns.Add("Status", GetType([Integer]))
+        m_DataTable.Columns.Add("Status", GetType(Integer))
         m_DataTable.Columns.Add("StatusText", GetType([String]))
         m_DataTable.Columns.Add("StatusColor", GetType([String]))
         m_DataTable.Columns.Add("SortDate", GetType([DateTime]))
