@@ -11,7 +11,6 @@ Public Class spFilter
 
     Private m_ResultCount As Integer
     Private m_IsLoading As Boolean
-    Private m_ShowInCalender As Boolean
     Private m_CachedSearches As New Dictionary(Of String, ISearchResultList)
 
     Public Property UID As String
@@ -53,13 +52,6 @@ Public Class spFilter
     ''' and then tells the check boxes itself through OnPropertyChanged.
     ''' </summary>
     Public Property ShowInCalender As Boolean
-        Get
-            Return m_ShowInCalender
-        End Get
-        Set(value As Boolean)
-            m_ShowInCalender = value
-        End Set
-    End Property
 
     Public Sub New(displayName As String)
         Me.DisplayName = displayName
