@@ -125,6 +125,8 @@ Public Class InfoListViewModel
             Return Result
         End Get
         Set(value As List(Of spFilter))
+            Dim allowChanges = Me.m_AllowChanges
+            Me.m_AllowChanges = False
             If Not Me.Filters Is Nothing Then
                 Me.Filters.ForEach(Sub(tFilter) tFilter.ShowInCalender = False)
             End If
@@ -145,6 +147,7 @@ Public Class InfoListViewModel
                 Me.FilterAll.ShowInCalender = False
             End If
 
+            Me.m_AllowChanges = allowChanges
             If Me.m_AllowChanges Then
                 Me.Refresh(False)
             End If

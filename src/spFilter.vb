@@ -11,6 +11,7 @@ Public Class spFilter
 
     Private m_ResultCount As Integer
     Private m_IsLoading As Boolean
+    Private m_ShowInCalender As Boolean
     Private m_CachedSearches As New Dictionary(Of String, ISearchResultList)
 
     Public Property UID As String
@@ -48,10 +49,20 @@ Public Class spFilter
     End Property
 
     ''' <summary>
-    ''' The check box flag. Setting it raises nothing: InfoListViewModel sets many flags at once
-    ''' and then tells the check boxes itself through OnPropertyChanged.
+    ''' The check box flag. A change raises PropertyChanged, which InfoListViewModel answers;
+    ''' setting the value it already has raises nothing.
     ''' </summary>
     Public Property ShowInCalender As Boolean
+        Get
+            Return m_ShowInCalender
+        End Get
+        Set(value As Boolean)
+            If m_ShowInCalender <> value Then
+                m_ShowInCalender = value
+                OnPropertyChanged("ShowInCalender")
+            End If
+        End Set
+    End Property
 
     Public Sub New(displayName As String)
         Me.DisplayName = displayName

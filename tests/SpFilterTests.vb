@@ -54,15 +54,17 @@ Public Class SpFilterTests
     End Sub
 
     <Fact>
-    Public Sub CountAndLoadingAreAnnounced()
+    Public Sub CountLoadingAndChangedTickAreAnnounced()
         Dim filter As New spFilter("Offene Aufträge")
         Dim announced As New List(Of String)
         AddHandler filter.PropertyChanged, Sub(sender, e) announced.Add(e.PropertyName)
 
         filter.IsLoading = True
         filter.ResultCount = 3
+        filter.ShowInCalender = True
+        filter.ShowInCalender = True
 
-        Assert.Equal({"IsLoading", "ResultCount"}, announced)
+        Assert.Equal({"IsLoading", "ResultCount", "ShowInCalender"}, announced)
     End Sub
 
 End Class
