@@ -1,40 +1,7 @@
 Public Class SpAlarmItemViewModel
-    Inherits BaseItemViewModel
+    Inherits SpFlagItemViewModel
 
     Public Sub New(rowView As DataRowView)
-        MyBase.New(rowView)
+        MyBase.New(rowView, "Quittiert", "Quittiert", "nicht Quittiert", "Alarmierungsmanagement", "Alarm_ShowAlarm", "Alarm", "des Alarms")
     End Sub
-
-    Public Overrides Sub SetStatus()
-        Try
-            If Me.Data IsNot Nothing Then
-                If Me.Data.Item("Quittiert") = True Then
-                    Me.Status = 1
-                    Me.StatusText = "Quittiert"
-                    Me.StatusColor = "#008000"
-                Else
-                    Me.Status = 0
-                    Me.StatusText = "nicht Quittiert"
-                    Me.StatusColor = "#FF0000"
-                End If
-            End If
-        Catch ex As Exception
-
-        End Try
-    End Sub
-
-    Protected Overrides Sub OnOpenItem(param As Object)
-        If Me.Data IsNot Nothing Then
-            Try
-                TORTERIO.SessionService.Set("RKVView_Plugin_Foreground", "Alarmierungsmanagement")
-                TORTERIO.SessionService.Set("Alarm_ShowAlarm", Me.Data.Item("ID").ToString)
-            Catch ex As Exception
-                MsgBox("Fehler beim Anzeigen des Alarms!" & vbCrLf & ex.ToString, MsgBoxStyle.Exclamation, "Alarm anzeigen...")
-            End Try
-        End If
-    End Sub
-
-    Protected Overrides Function OnCanOpenItem(param As Object) As Boolean
-        Return True
-    End Function
 End Class

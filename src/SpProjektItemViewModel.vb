@@ -1,40 +1,7 @@
 Public Class SpProjektItemViewModel
-    Inherits BaseItemViewModel
+    Inherits SpFlagItemViewModel
 
     Public Sub New(rowView As DataRowView)
-        MyBase.New(rowView)
+        MyBase.New(rowView, "Abgeschlossen", "Abgeschlossen", "Offen", "Projektmanagement", "Projekt_ShowProjekt", "Projekt", "des Projekts")
     End Sub
-
-    Public Overrides Sub SetStatus()
-        Try
-            If Me.Data IsNot Nothing Then
-                If Me.Data.Item("Abgeschlossen") = True Then
-                    Me.Status = 1
-                    Me.StatusText = "Abgeschlossen"
-                    Me.StatusColor = "#008000"
-                Else
-                    Me.Status = 0
-                    Me.StatusText = "Offen"
-                    Me.StatusColor = "#FF0000"
-                End If
-            End If
-        Catch ex As Exception
-
-        End Try
-    End Sub
-
-    Protected Overrides Sub OnOpenItem(param As Object)
-        If Me.Data IsNot Nothing Then
-            Try
-                TORTERIO.SessionService.Set("RKVView_Plugin_Foreground", "Projektmanagement")
-                TORTERIO.SessionService.Set("Projekt_ShowProjekt", Me.Data.Item("ID").ToString)
-            Catch ex As Exception
-                MsgBox("Fehler beim Anzeigen des Projekts!" & vbCrLf & ex.ToString, MsgBoxStyle.Exclamation, "Projekt anzeigen...")
-            End Try
-        End If
-    End Sub
-
-    Protected Overrides Function OnCanOpenItem(param As Object) As Boolean
-        Return True
-    End Function
 End Class

@@ -1,40 +1,7 @@
 Public Class SpWartungItemViewModel
-    Inherits BaseItemViewModel
+    Inherits SpFlagItemViewModel
 
     Public Sub New(rowView As DataRowView)
-        MyBase.New(rowView)
+        MyBase.New(rowView, "Erledigt", "Erledigt", "Fällig", "Wartungen", "Wartung_ShowWartung", "Wartung", "der Wartung")
     End Sub
-
-    Public Overrides Sub SetStatus()
-        Try
-            If Me.Data IsNot Nothing Then
-                If Me.Data.Item("Erledigt") = True Then
-                    Me.Status = 1
-                    Me.StatusText = "Erledigt"
-                    Me.StatusColor = "#008000"
-                Else
-                    Me.Status = 0
-                    Me.StatusText = "Fällig"
-                    Me.StatusColor = "#FF0000"
-                End If
-            End If
-        Catch ex As Exception
-
-        End Try
-    End Sub
-
-    Protected Overrides Sub OnOpenItem(param As Object)
-        If Me.Data IsNot Nothing Then
-            Try
-                TORTERIO.SessionService.Set("RKVView_Plugin_Foreground", "Wartungen")
-                TORTERIO.SessionService.Set("Wartung_ShowWartung", Me.Data.Item("ID").ToString)
-            Catch ex As Exception
-                MsgBox("Fehler beim Anzeigen der Wartung!" & vbCrLf & ex.ToString, MsgBoxStyle.Exclamation, "Wartung anzeigen...")
-            End Try
-        End If
-    End Sub
-
-    Protected Overrides Function OnCanOpenItem(param As Object) As Boolean
-        Return True
-    End Function
 End Class
