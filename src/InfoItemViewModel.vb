@@ -123,7 +123,9 @@ Public Class InfoItemViewModel
     ''' for Nothing.
     ''' </summary>
     Public Shared Function ToBitmapImage(ico As Drawing.Icon) As BitmapImage
-        Return ToBitmapImage(ico.ToBitmap())
+        Using bitmap As Drawing.Bitmap = ico.ToBitmap()
+            Return ToBitmapImage(bitmap)
+        End Using
     End Function
     ''' <summary>
     ''' Returns Nothing when the bitmap is Nothing and also when encoding fails, so callers must

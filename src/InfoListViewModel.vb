@@ -1350,15 +1350,16 @@ Public Class InfoListViewModel
                     errorRow("Filter") = "Es konnten keine Daten gefunden werden!" + vbNewLine + "Stellen Sie sicher das das entsprechende Modul geöffnet ist und laden Sie die Anzeige neu."
                     Me.m_DataTable.Rows.Add(errorRow)
                 End If
-                filter.IsLoading = False
             End If
         Catch ex As Exception
             TORTERIO.LogHandler.ShowError(GetType(InfoListViewModel), "Fehler beim Laden der Daten!", ex)
         Finally
-            ' Runs after every filter, even on error, on a thread-pool thread.
-            Task.Run(Sub()
-                         Me.UpdateFilterAllCount()
-                     End Sub)
+            ' Runs after every filter, even on error or when cancelled midway, on the UI thread
+            ' that the awaits return to, where LoadFilterCount also counts.
+            If Not filter Is Nothing Then
+                filter.IsLoading = False
+            End If
+            Me.UpdateFilterAllCount()
         End Try
 
     End Function

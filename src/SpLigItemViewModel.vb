@@ -23,23 +23,27 @@ Public Class SpLigItemViewModel
     End Sub
 
     ''' <summary>
-    ''' There is no Try here. A DBNull or missing ABSCHLUSS value throws out of the Data setter and
-    ''' out of the constructor. Status is never set.
+    ''' A DBNull or missing ABSCHLUSS value is caught here and leaves the previous status text and
+    ''' colour unchanged. Status is never set.
     ''' </summary>
     Public Overrides Sub SetStatus()
-        If Me.Data IsNot Nothing Then
-            'Umsetzung: benötigte Rückgabewerte
-            '1. Status, 2. Status-Text 3. Statusfarbe als Hexwert "#XXXXXXXX"
-            'Alles drei als Objekt-Eigenschaften setzen!
-            '-----------------------------------------------------------------
-            If Me.Data.Item("ABSCHLUSS") = True Then
-                Me.StatusText = "Abgeschlossen"
-                Me.StatusColor = "#008000"
-            Else
-                Me.StatusText = "Offen"
-                Me.StatusColor = "#FF0000"
+        Try
+            If Me.Data IsNot Nothing Then
+                'Umsetzung: benötigte Rückgabewerte
+                '1. Status, 2. Status-Text 3. Statusfarbe als Hexwert "#XXXXXXXX"
+                'Alles drei als Objekt-Eigenschaften setzen!
+                '-----------------------------------------------------------------
+                If Me.Data.Item("ABSCHLUSS") = True Then
+                    Me.StatusText = "Abgeschlossen"
+                    Me.StatusColor = "#008000"
+                Else
+                    Me.StatusText = "Offen"
+                    Me.StatusColor = "#FF0000"
+                End If
             End If
-        End If
+        Catch ex As Exception
+
+        End Try
     End Sub
 
     Protected Overrides Function OnCanOpenItem(param As Object) As Boolean

@@ -77,6 +77,7 @@ Public Class ItemViewModelTests
 
         Assert.Null(item.StatusText)
         Assert.True(item.CommandOpenItem.CanExecute(Nothing))
+        Assert.Null(New SpLigItemViewModel(Row("LIEGID", 5, "JAHR", 2023, "QUARTAL", 2)).StatusText)
     End Sub
 
 End Class
