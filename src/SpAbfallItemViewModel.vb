@@ -12,10 +12,6 @@ Public Class SpAbfallItemViewModel
     Public Overrides Sub SetStatus()
         Try
             If Me.Data IsNot Nothing Then
-                'Umsetzung: benötigte Rückgabewerte
-                '1. Status, 2. Status-Text 3. Statusfarbe als Hexwert "#XXXXXXXX"
-                'Alles drei als Objekt-Eigenschaften setzen!
-                '-----------------------------------------------------------------
                 If Me.Data.Item("Quittiert") = True OrElse Me.Data.Item("Quittiert") = 1 Then
                     Me.StatusText = "Quittiert"
                     Me.StatusColor = "#008000"

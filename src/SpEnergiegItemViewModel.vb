@@ -27,10 +27,6 @@ Public Class SpEnergiegItemViewModel
     Public Overrides Sub SetStatus()
         Try
             If Me.Data IsNot Nothing Then
-                'Umsetzung: benötigte Rückgabewerte
-                '1. Status, 2. Status-Text 3. Statusfarbe als Hexwert "#XXXXXXXX"
-                'Alles drei als Objekt-Eigenschaften setzen!
-                '-----------------------------------------------------------------
                 If Me.Data.Item("BezAbgeschlossen") = True AndAlso (Me.Data.Item("abgeschlossen") = True OrElse Me.Data.Item("abgeschlossen") = 1) Then
                     Me.StatusText = "Abeschlossen"
                     Me.StatusColor = "#008000"

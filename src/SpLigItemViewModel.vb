@@ -29,10 +29,6 @@ Public Class SpLigItemViewModel
     Public Overrides Sub SetStatus()
         Try
             If Me.Data IsNot Nothing Then
-                'Umsetzung: benötigte Rückgabewerte
-                '1. Status, 2. Status-Text 3. Statusfarbe als Hexwert "#XXXXXXXX"
-                'Alles drei als Objekt-Eigenschaften setzen!
-                '-----------------------------------------------------------------
                 If Me.Data.Item("ABSCHLUSS") = True Then
                     Me.StatusText = "Abgeschlossen"
                     Me.StatusColor = "#008000"

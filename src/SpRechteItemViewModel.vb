@@ -29,10 +29,6 @@ Public Class SpRechteItemViewModel
         ' status values unchanged.
         Try
             If Me.Data IsNot Nothing Then
-                'Umsetzung: benötigte Rückgabewerte
-                '1. Status, 2. Status-Text 3. Statusfarbe als Hexwert "#XXXXXXXX"
-                'Alles drei als Objekt-Eigenschaften setzen!
-                '-----------------------------------------------------------------
                 Me.Status = Me.Data.Item("Quittiert")
                 ' Only -1 counts as acknowledged. VB converts Boolean True to -1, so a stored 1
                 ' shows as not acknowledged.
