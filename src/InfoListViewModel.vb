@@ -604,7 +604,7 @@ Public Class InfoListViewModel
                 If m_LoadView Then
                     Dim sDR As DataRow = TORTERIO.BLL.FMStartPage.GetSavedViewFromDB(Me.m_datasource, DRARALIOSecurityProvider.CurrentUser.ID)
                     Dim modus As String = sDR("modus").ToString
-                    Dim defaultGuid As String = Guid.Parse("00000000-0000-0000-0000-000000000000").ToString
+                    Dim defaultGuid As String = Guid.Empty.ToString
 
                     If sDR IsNot Nothing Then
                         ' EyesUID holds sub-filter UIDs as written by OnSaveView, each followed by
@@ -1042,7 +1042,7 @@ Public Class InfoListViewModel
             Dim sDR As DataRow = TORTERIO.BLL.FMStartPage.GetSavedViewFromDB(Me.m_datasource, DRARALIOSecurityProvider.CurrentUser.ID)
             Dim provider As String = Me.CurrentProvider(True).DisplayName.ToString
             Dim modus As String = Me.SelectedModus.ToString
-            Dim defaultGuid As String = Guid.Parse("00000000-0000-0000-0000-000000000000").ToString
+            Dim defaultGuid As String = Guid.Empty.ToString
             Dim bm As New TORTERIO.BLL.InsertUpateManager(Me.m_datasource, "T_FM_Startseite_Filter")
             If sDR IsNot Nothing Then
                 m_ViewRow = sDR
