@@ -16,7 +16,6 @@ Public MustInherit Class BaseViewModel
         Lieg = 4
     End Enum
 
-    Private p_CombinedFilter As spFilter
     Public Const CombinedFilterText As String = "combined"
 
     '---------------------------------

@@ -402,7 +402,7 @@ Public Class InfoListViewModel
             If oldProvider Is Nothing Then
                 If Providername <> "" Then
                     For Each provider In ProviderList
-                        If provider.DisplayName.ToString = Providername Then
+                        If provider.DisplayName = Providername Then
                             Me.CurrentProvider(False) = provider
                             Exit For
                         End If
@@ -787,9 +787,9 @@ Public Class InfoListViewModel
         dataRow("Data") = data
         ' Concatenates all source values; e.g. "A" and 5 give "A5".
         dataRow("Filter") = CreateFilterFromRow(data.Row)
-        If provider.SortDateColumn IsNot Nothing AndAlso provider.SortDateColumn <> "" AndAlso Not provider.SortDateColumn Is String.Empty Then
+        If provider.SortDateColumn IsNot Nothing AndAlso provider.SortDateColumn <> "" Then
             If data.Row.Table.Columns.Contains(provider.SortDateColumn) Then
-                If data(provider.SortDateColumn) IsNot Nothing AndAlso Not IsDBNull(data(provider.SortDateColumn)) AndAlso data(provider.SortDateColumn).ToString <> "" AndAlso data(provider.SortDateColumn) IsNot String.Empty Then
+                If data(provider.SortDateColumn) IsNot Nothing AndAlso Not IsDBNull(data(provider.SortDateColumn)) AndAlso data(provider.SortDateColumn).ToString <> "" Then
                     Try
                         dataRow("SortDate") = data(provider.SortDateColumn)
                     Catch ex As Exception
@@ -800,7 +800,7 @@ Public Class InfoListViewModel
         End If
         dataRow("ModulColor") = filter.Color
 
-        If provider.ItemIDColumn IsNot Nothing AndAlso provider.ItemIDColumn <> "" AndAlso Not provider.ItemIDColumn Is String.Empty Then
+        If provider.ItemIDColumn IsNot Nothing AndAlso provider.ItemIDColumn <> "" Then
             If data.Row.Table.Columns.Contains(provider.ItemIDColumn) Then
                 Try
                     dataRow("ItemID") = data(provider.ItemIDColumn)
@@ -809,7 +809,7 @@ Public Class InfoListViewModel
                 End Try
             End If
         End If
-        If provider.ItemTitleColumn IsNot Nothing AndAlso provider.ItemTitleColumn <> "" AndAlso Not provider.ItemTitleColumn Is String.Empty Then
+        If provider.ItemTitleColumn IsNot Nothing AndAlso provider.ItemTitleColumn <> "" Then
             If data.Row.Table.Columns.Contains(provider.ItemTitleColumn) Then
                 Try
                     dataRow("ItemTitle") = data(provider.ItemTitleColumn)
@@ -893,20 +893,18 @@ Public Class InfoListViewModel
     ''' UpdateCalendar and GetInfoItem. SortDate is typed DateTime, so non-date values are rejected.
     ''' </summary>
     Private Sub GenerateTable()
-        m_DataTable = Nothing
-
         m_DataTable = New DataTable()
-        m_DataTable.Columns.Add("Modul", GetType([String]))
-        m_DataTable.Columns.Add("ModulName", GetType([String]))
-        m_DataTable.Columns.Add("ModulIcon", GetType([BitmapImage]))
-        m_DataTable.Columns.Add("ModulInfo", GetType([String]))
-        m_DataTable.Columns.Add("Data", GetType([DataRowView]))
-        m_DataTable.Columns.Add("Filter", GetType([String]))
+        m_DataTable.Columns.Add("Modul", GetType(String))
+        m_DataTable.Columns.Add("ModulName", GetType(String))
+        m_DataTable.Columns.Add("ModulIcon", GetType(BitmapImage))
+        m_DataTable.Columns.Add("ModulInfo", GetType(String))
+        m_DataTable.Columns.Add("Data", GetType(DataRowView))
+        m_DataTable.Columns.Add("Filter", GetType(String))
         m_DataTable.Columns.Add("Status", GetType(Integer))
-        m_DataTable.Columns.Add("StatusText", GetType([String]))
-        m_DataTable.Columns.Add("StatusColor", GetType([String]))
-        m_DataTable.Columns.Add("SortDate", GetType([DateTime]))
-        m_DataTable.Columns.Add("ModulColor", GetType([String]))
+        m_DataTable.Columns.Add("StatusText", GetType(String))
+        m_DataTable.Columns.Add("StatusColor", GetType(String))
+        m_DataTable.Columns.Add("SortDate", GetType(DateTime))
+        m_DataTable.Columns.Add("ModulColor", GetType(String))
         m_DataTable.Columns.Add("ItemID", GetType(String))
         m_DataTable.Columns.Add("ItemTitle", GetType(String))
     End Sub
@@ -1040,15 +1038,11 @@ Public Class InfoListViewModel
         If MsgBox("Wollen Sie diese Ansicht speichern?", MsgBoxStyle.YesNo Or MsgBoxStyle.Information) = MsgBoxResult.Yes Then
             Dim EyesUids As String = ""
             Dim sDR As DataRow = TORTERIO.BLL.FMStartPage.GetSavedViewFromDB(Me.m_datasource, DRARALIOSecurityProvider.CurrentUser.ID)
-            Dim provider As String = Me.CurrentProvider(True).DisplayName.ToString
+            Dim provider As String = Me.CurrentProvider(True).DisplayName
             Dim modus As String = Me.SelectedModus.ToString
             Dim defaultGuid As String = Guid.Empty.ToString
             Dim bm As New TORTERIO.BLL.InsertUpateManager(Me.m_datasource, "T_FM_Startseite_Filter")
-            If sDR IsNot Nothing Then
-                m_ViewRow = sDR
-            Else
-                m_ViewRow = Nothing
-            End If
+            m_ViewRow = sDR
             'Selected filters
             For Each filter As spFilter In m_Filters
                 If filter.ShowInCalender AndAlso filter.SubFilters.Count > 0 Then
@@ -1184,7 +1178,7 @@ Public Class InfoListViewModel
     ''' and Modul, or Nothing.
     ''' </summary>
     Friend Function GetInfoItem(itemID As String, modulName As String) As ucInfoItem
-        Dim row = (From drv As DataRowView In Me.Data.ToTable.DefaultView.Cast(Of Object) Where drv("ItemID").ToString = itemID And drv("Modul").ToString = modulName).FirstOrDefault()
+        Dim row = (From drv As DataRowView In Me.Data.ToTable.DefaultView Where drv("ItemID").ToString = itemID And drv("Modul").ToString = modulName).FirstOrDefault()
         If row IsNot Nothing Then
             Dim Result As New ucInfoItem() With {.ModulContentDataContext = row("Data"), .DataContext = row}
             Return Result
@@ -1302,13 +1296,6 @@ Public Class InfoListViewModel
                 Dim providerIcon As BitmapImage
                 Dim provider As ISearchProvider = Me.GetProviderByName(filter.GetModusFilter(Me.SelectedModus).ProviderName)
                 If provider IsNot Nothing Then
-                    Dim EyesName As String
-                    If provider.PluginName Is Nothing Then
-                        EyesName = ""
-                    Else
-                        EyesName = provider.PluginName
-                    End If
-
                     providerIcon = InfoItemViewModel.ToBitmapImage(provider.PluginIcon)
 
                     ' ct = Nothing compares with the default token, which can never be cancelled,

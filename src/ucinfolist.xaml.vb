@@ -65,7 +65,7 @@ Public Class ucInfoList
                 cv.Refresh()
             End If
         Catch ex As Exception
-            ex = ex
+
         End Try
     End Sub
 
