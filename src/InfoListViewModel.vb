@@ -592,10 +592,10 @@ Public Class InfoListViewModel
 
                 ' Keeps the all-filters entry and those display filters that have a sub-filter for
                 ' the current mode.
-                Dim tFilers As New List(Of spFilter)
+                Dim tFilters As New List(Of spFilter)
                 For Each tFilter As spFilter In filtersByDisplayName.Values
                     If tFilter Is Me.FilterAll OrElse Not tFilter.GetModusFilter(Me.SelectedModus) Is Nothing Then
-                        tFilers.Add(tFilter)
+                        tFilters.Add(tFilter)
                     End If
                 Next
 
@@ -617,7 +617,7 @@ Public Class InfoListViewModel
 
                         For Each EyesUID As String In EyesUids
                             If EyesUID <> "" Then
-                                For Each tFilter As spFilter In tFilers
+                                For Each tFilter As spFilter In tFilters
                                     ' A display filter is ticked when its sub-filter for the saved
                                     ' mode, or else for the fallback key, carries this UID.
                                     If If(tFilter.SubFilters?.Count > 0, tFilter.SubFilters.Keys.Contains(modus), False) AndAlso tFilter.SubFilters(modus).UID.ToString = EyesUID Then
@@ -664,7 +664,7 @@ Public Class InfoListViewModel
                     SelectedZoom = 1
                 End If
 
-                Me.Filters = tFilers
+                Me.Filters = tFilters
 
                 Me.m_AllowChanges = True
                 ' The all-filters entry is selected only when nothing else is selected.
