@@ -323,7 +323,6 @@ Public Class InfoListViewModel
         End Set
     End Property
 
-    Private m_ViewRow As DataRow
 #End Region
 
     ''' <summary>
@@ -1042,7 +1041,6 @@ Public Class InfoListViewModel
             Dim modus As String = Me.SelectedModus.ToString
             Dim defaultGuid As String = Guid.Empty.ToString
             Dim bm As New TORTERIO.BLL.InsertUpateManager(Me.m_datasource, "T_FM_Startseite_Filter")
-            m_ViewRow = sDR
             'Selected filters
             For Each filter As spFilter In m_Filters
                 If filter.ShowInCalender AndAlso filter.SubFilters.Count > 0 Then
@@ -1064,7 +1062,7 @@ Public Class InfoListViewModel
             Else
                 bm.AddDataParameter("ShowCalender", False)
             End If
-            If m_ViewRow IsNot Nothing Then
+            If sDR IsNot Nothing Then
                 bm.AddWhereParameter("UserID", DRARALIOSecurityProvider.CurrentUser.ID)
                 bm.PerformUpdate()
             Else

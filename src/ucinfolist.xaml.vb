@@ -6,7 +6,6 @@ Imports TORTERIO.Wpf.Controls
 Public Class ucInfoList
     Inherits MahApps.Metro.Controls.MetroContentControl
     Private m_ViewModel As InfoListViewModel
-    Private m_AllowChanges As Boolean = True
 
     Public Shared BlurProperty As DependencyProperty = DependencyProperty.Register("Blur", GetType(Double), GetType(ucInfoList))
     Public Property Blur() As Double
