@@ -1284,7 +1284,7 @@ Public Class InfoListViewModel
     ''' Reuses the cached result for the current mode unless reload is set. Once cancelled, it stops
     ''' adding rows midway, and rows already added stay.
     ''' </summary>
-    Private Async Function LoadFilterData(filter As spFilter, reload As Boolean, Optional ct As Threading.CancellationToken = Nothing) As Task(Of Boolean)
+    Private Async Function LoadFilterData(filter As spFilter, reload As Boolean, Optional ct As Threading.CancellationToken = Nothing) As Task
         Try
             If Not filter Is Nothing Then
                 filter.IsLoading = True
